@@ -37,16 +37,21 @@ Module Module1
 
                 Console.WriteLine("Deleting Folder:" + FolderName)
                 DeleteFolderContents(FolderName, "xyzzy")
-                ' The non-recursive Directory.Delete needs an empty folder; any failure exits the
-                ' Try and skips all remaining folders and files.
-                Directory.Delete(FolderName)
+                ' The non-recursive Directory.Delete needs an empty folder; a folder that can't be
+                ' deleted is skipped, not the remaining folders and files.
+                Try
+                    Directory.Delete(FolderName)
+                Catch ex As Exception
+                    Debug.WriteLine(ex.Message)
+                End Try
             Next
 
 
             'remove identified files
             For Each FileName In ListOfFilesToDelete
                 Console.WriteLine("Item:" + FileName)
-                File.Delete(FileName)
+                ' A shortcut inside a deleted folder is gone already.
+                If File.Exists(FileName) Then File.Delete(FileName)
             Next
         Catch ex As Exception
             ' do nothing
@@ -94,6 +99,7 @@ Module Module1
         Dim SubFolder As String
         Try
             For Each FileName In Directory.GetFiles(FolderName)
+                File.SetAttributes(FileName, FileAttributes.Normal) 'File.Delete fails on a read-only file
                 File.Delete(FileName)
             Next
             For Each SubFolder In Directory.GetDirectories(FolderName)

@@ -70,6 +70,9 @@ Public Class Module1Tests
     <Fact>
     Public Sub DeletesShortcutsInProfileSubfolders()
         LayOut()
+        ' A shortcut in a program group of the profile listed first: its folder is deleted before
+        ' the shortcuts, and the other profile's shortcut, found after it, must still be deleted.
+        Touch(Path.GetFileName(Directory.GetDirectories(Entry())(0)), GroupName, ShortcutName)
         Dim lines As String() = RunProgram()
         For Each shortcut As String In {Entry("alice", "Desktop", ShortcutName), Entry("bob", "Desktop", ShortcutName)}
             Assert.False(File.Exists(shortcut))
