@@ -77,7 +77,7 @@ Module Module1
     End Sub
 
     Public Sub DirSearch(ByVal sDir As String, ByVal sDirToFind As String)
-        Dim d As String, f As String
+        Dim d As String
         Try
             For Each d In Directory.GetDirectories(sDir)
                 If Path.GetFileName(d) = sDirToFind Then
