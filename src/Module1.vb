@@ -11,11 +11,11 @@ Module Module1
 
         ' Delete corrupt settings file
         Try
-            Dim gotofile As String = "C:\Program Files\Agilent\Optical Dispersion Analyzer\LastState.oda"
+            Dim SettingsFile As String = "C:\Program Files\Agilent\Optical Dispersion Analyzer\LastState.oda"
             ' File.Delete fails on a read-only file, so the attribute is cleared first; a missing
             ' file throws here and is ignored.
-            IO.File.SetAttributes(gotofile, FileAttributes.Normal) 'set the file attribute to normal from read only
-            IO.File.Delete(gotofile)
+            IO.File.SetAttributes(SettingsFile, FileAttributes.Normal) 'set the file attribute to normal from read only
+            IO.File.Delete(SettingsFile)
         Catch ex As Exception
             ' do nothing
         End Try
